@@ -109,7 +109,7 @@ Public Class clsCube
         End If
 
         Select Case Side
-            Case eCubeSide.csLeft
+            Case eCubeSide.cLeft
                 'turn all x-pieces to the left
 
                 For lngCount = 0 To 25
@@ -118,31 +118,31 @@ Public Class clsCube
                     ' than the animated mesh position.
                     If v.x = 1 Then Piece(lngCount).RotateX(I, Speed)
                 Next lngCount
-            Case eCubeSide.csRight
+            Case eCubeSide.cRight
                 'turn all x-pieces to the right
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos
                     If v.x = -1 Then Piece(lngCount).RotateX(I, Speed)
                 Next lngCount
-            Case eCubeSide.csTop
+            Case eCubeSide.cTop
                 'turn all y-pieces to the up
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos
                     If v.y = 1 Then Piece(lngCount).RotateY(I, Speed)
                 Next lngCount
-            Case eCubeSide.csBottom
+            Case eCubeSide.cBottom
                 'turn all y-pieces to the down
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos
                     If v.y = -1 Then Piece(lngCount).RotateY(I, Speed)
                 Next lngCount
-            Case eCubeSide.csBack
+            Case eCubeSide.cBack
                 'turn all z-pieces to the back
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos
                     If v.z = -1 Then Piece(lngCount).RotateZ(I, Speed)
                 Next lngCount
-            Case eCubeSide.csFront
+            Case eCubeSide.cFront
                 'turn all z-pieces to the front
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos

@@ -319,6 +319,28 @@ Public Class clsGameIcon
             .SetScale(100, 1, 100)
         End With
     End Sub
+    ''' <summary>
+    ''' Called each frame after the camera: shows the icon on the face under the last pick, or
+    ''' hides it where the pick met no face of a middle or edge piece.
+    ''' </summary>
+    Public Sub Update()
+        UpdateCam()
+
+        If TV.ColResult.IsCollision Then
+            Index = MeshIndex(TV.ColResult.GetCollisionMesh.GetIndex)
+        Else
+            Index = -1
+        End If
+
+        If Index = -1 Then
+            Mesh.Enable(False)
+        Else
+            Dim vecPos As TV_3DVECTOR = Game.Objects.Cube.GetPosition(Index)
+            Mesh.SetPosition(vecPos.x, vecPos.y, vecPos.z)
+            SetMesh(Index)
+            Mesh.Enable(True)
+        End If
+    End Sub
     Public ReadOnly Property Tex() As Long
         Get
             Tex = lngTex

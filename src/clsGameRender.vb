@@ -25,4 +25,13 @@ Public Class clsGameRender
 
     End Sub
 
+    '--------------------------------------------------------------------------------
+    Public Sub Render()
+        '--------------------------------------------------------------------------------
+        ' Draw the frame: clear, render the scene's meshes, show it
+        TV.Engine.Clear()
+        TV.Scene.RenderAllMeshes()
+        TV.Engine.RenderToScreen()
+    End Sub
+
 End Class

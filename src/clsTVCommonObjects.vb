@@ -285,6 +285,13 @@ Public Class clsTVCommonObjects
         End Get
     End Property
 
+    ''' <summary>
+    ''' Steps the physics by this frame's elapsed time while the tPhysics_Update toggle is on.
+    ''' </summary>
+    Public Sub UpdatePhysics()
+        If MyToggle(clsToggles.MyToggleEnum.tPhysics_Update) Then MyPhysics.Simulate(sngTimeElapsed)
+    End Sub
+
     Public Function PhysicsMat(ByVal Value As Constants.ePhysicsMaterial) As Long
         PhysicsMat = lngPMats(Value)
     End Function
@@ -303,16 +310,16 @@ Public Class clsTVCommonObjects
             .SetEmissive(lngNew, 0, 0, 0, 1)
             .SetSpecular(lngNew, 0.1, 0.1, 0.1, 1)
             .SetPower(lngNew, 32)
-            lngLMats(Constants.eLightMaterial.lNormal) = lngNew
+            lngLMats(Constants.eLightMaterial.lStandard) = lngNew
 
             lngNew = .CreateMaterial()
             .SetAmbient(lngNew, 0, 0, 0, 1)
             .SetDiffuse(lngNew, 0.8, 0.8, 0.8, 1)
             .SetEmissive(lngNew, 0, 0, 0, 1)
             .SetSpecular(lngNew, 0.5, 0.5, 0.5, 1)
-            ' Power 1024, against 32 for lNormal, gives a much tighter specular spot.
+            ' Power 1024, against 32 for lStandard, gives a much tighter specular spot.
             .SetPower(lngNew, 1024)
-            lngLMats(Constants.eLightMaterial.lHighlight) = lngNew
+            lngLMats(Constants.eLightMaterial.lShiny) = lngNew
 
             lngNew = .CreateMaterial()
             .SetAmbient(lngNew, 0, 0, 0, 1)
@@ -329,7 +336,7 @@ Public Class clsTVCommonObjects
             .SetEmissive(lngNew, 0, 0, 0, 0)
             .SetSpecular(lngNew, 0, 0, 0, 0)
             .SetPower(lngNew, 0)
-            lngLMats(Constants.eLightMaterial.lNoLight) = lngNew
+            lngLMats(Constants.eLightMaterial.lInvisible) = lngNew
 
             lngNew = .CreateMaterial()
             ' Same as lEmissive but with every alpha at 0.25.
