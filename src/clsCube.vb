@@ -91,8 +91,8 @@ Public Class clsCube
     End Sub
 
     ''' <summary>
-    ''' Side selects a layer by coordinate: Left x = 1, Right x = -1, Top y = 1, Bottom y = -1,
-    ''' Front z = 1, Back z = -1. Clockwise maps to +1 and counter-clockwise to -1.
+    ''' Side selects a layer by coordinate: Left x = -1, Right x = 1, Top y = 1, Bottom y = -1,
+    ''' Front z = -1, Back z = 1. Clockwise maps to +1 and counter-clockwise to -1.
     ''' </summary>
     Public Function Rotate(ByVal Side As eCubeSide, ByVal Clockwise As Boolean, ByVal Speed As Single) As Boolean
         Dim lngCount As Long, I As Long, v As MTV3D65.TV_3DVECTOR
@@ -116,13 +116,13 @@ Public Class clsCube
                     v = Piece(lngCount).Pos
                     ' The comparison is exact, so Pos must hold whole -1, 0 or 1 values rather
                     ' than the animated mesh position.
-                    If v.x = 1 Then Piece(lngCount).RotateX(I, Speed)
+                    If v.x = -1 Then Piece(lngCount).RotateX(I, Speed)
                 Next lngCount
             Case eCubeSide.cRight
                 'turn all x-pieces to the right
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos
-                    If v.x = -1 Then Piece(lngCount).RotateX(I, Speed)
+                    If v.x = 1 Then Piece(lngCount).RotateX(I, Speed)
                 Next lngCount
             Case eCubeSide.cTop
                 'turn all y-pieces to the up
@@ -140,13 +140,13 @@ Public Class clsCube
                 'turn all z-pieces to the back
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos
-                    If v.z = -1 Then Piece(lngCount).RotateZ(I, Speed)
+                    If v.z = 1 Then Piece(lngCount).RotateZ(I, Speed)
                 Next lngCount
             Case eCubeSide.cFront
                 'turn all z-pieces to the front
                 For lngCount = 0 To 25
                     v = Piece(lngCount).Pos
-                    If v.z = 1 Then Piece(lngCount).RotateZ(I, Speed)
+                    If v.z = -1 Then Piece(lngCount).RotateZ(I, Speed)
                 Next lngCount
         End Select
 
