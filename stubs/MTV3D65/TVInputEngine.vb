@@ -9,6 +9,8 @@ Namespace MTV3D65
         Private Down As New HashSet(Of Integer)
         Private Buffer As New List(Of TV_KEYDATA)
         Private Buttons As MouseButtons
+        ''' <summary>Buttons pressed since the last GetMouseState, so that a click between two reads counts.</summary>
+        Private Pressed As MouseButtons
         Private MouseAt As Drawing.Point
         Private MouseRead As Drawing.Point
         Private Wheel As Integer
@@ -27,6 +29,7 @@ Namespace MTV3D65
             Down.Clear()
             Buffer.Clear()
             Buttons = MouseButtons.None
+            Pressed = MouseButtons.None
             Wheel = 0
             If Window Is Nothing Then Exit Sub
             AddHandler Window.KeyDown, AddressOf KeyDown
@@ -50,16 +53,18 @@ Namespace MTV3D65
             Buffer.Clear()
         End Sub
 
-        ''' <summary>Movement and wheel (120 a notch) since the last call, and the buttons held now.</summary>
+        ''' <summary>Movement and wheel (120 a notch) since the last call, and the buttons held now or pressed since.</summary>
         Public Sub GetMouseState(ByRef X As Integer, ByRef Y As Integer, ByRef Left As Boolean, ByRef Right As Boolean, _
                                  ByRef Middle As Boolean, ByRef Back As Boolean, ByRef Scroll As Integer)
             X = MouseAt.X - MouseRead.X
             Y = MouseAt.Y - MouseRead.Y
             MouseRead = MouseAt
-            Left = (Buttons And MouseButtons.Left) <> 0
-            Right = (Buttons And MouseButtons.Right) <> 0
-            Middle = (Buttons And MouseButtons.Middle) <> 0
-            Back = (Buttons And MouseButtons.XButton1) <> 0
+            Dim Held As MouseButtons = Buttons Or Pressed
+            Pressed = MouseButtons.None
+            Left = (Held And MouseButtons.Left) <> 0
+            Right = (Held And MouseButtons.Right) <> 0
+            Middle = (Held And MouseButtons.Middle) <> 0
+            Back = (Held And MouseButtons.XButton1) <> 0
             Scroll = Wheel
             Wheel = 0
         End Sub
@@ -92,6 +97,7 @@ Namespace MTV3D65
         Private Sub MouseDown(ByVal sender As Object, ByVal e As MouseEventArgs)
             MouseAt = e.Location
             Buttons = Buttons Or e.Button
+            Pressed = Pressed Or e.Button
         End Sub
 
         Private Sub MouseUp(ByVal sender As Object, ByVal e As MouseEventArgs)
