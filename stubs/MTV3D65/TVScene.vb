@@ -1,5 +1,7 @@
 ' Stand-in for the 3D engine's scene, camera and mouse pick. It keeps the meshes and the camera and
 ' answers picks against box meshes; it draws nothing.
+<Assembly: Runtime.CompilerServices.InternalsVisibleTo("TV3DApplication.Tests")>
+
 Namespace MTV3D65
 
     Public Class TVScene
