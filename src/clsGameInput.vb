@@ -11,6 +11,7 @@ Public Class clsGameInput
     ''' GetKeyBuffer.
     ''' </summary>
     Private KeyArray(255) As MTV3D65.TV_KEYDATA
+    Private MB1 As Boolean
 
 
     '--------------------------------------------------------------------------------
@@ -93,6 +94,8 @@ Public Class clsGameInput
                     If TV.CamDistance < 2 Then TV.CamDistance = 3
                 End If        'If lngY <> 0 Then
             End If            'If bolRight Or lngZ <> 0 Then
+            ' The button is followed here too, so letting go of Ctrl before it is no click.
+            MB1 = bolLeft
 
         Else
             ' Update icon(s)
@@ -160,7 +163,6 @@ Public Class clsGameInput
     ''' every frame the button is held.
     ''' </summary>
     Private Sub CheckMouseClicks(ByVal B1 As Boolean)
-        Static MB1 As Boolean
         Dim Clicked As Boolean = False
 
         If Not MB1 And B1 Then Clicked = True
