@@ -91,6 +91,7 @@ Partial Public Class clsPiece
             vecRotDir.x = Value
             booRotating = True
             sngSpeed = Speed
+            RotateX = True
         End If
     End Function
     Public Function RotateY(ByVal Value As Long, ByVal Speed As Single) As Boolean
@@ -100,6 +101,7 @@ Partial Public Class clsPiece
             vecRotDir.y = Value
             booRotating = True
             sngSpeed = Speed
+            RotateY = True
         End If
     End Function
     Public Function RotateZ(ByVal Value As Long, ByVal Speed As Single) As Boolean
@@ -109,6 +111,7 @@ Partial Public Class clsPiece
             vecRotDir.z = Value
             booRotating = True
             sngSpeed = Speed
+            RotateZ = True
         End If
     End Function
     Public Function Update() As Boolean
