@@ -50,6 +50,7 @@ Public Class clsCube
 
         'Save the state upon request destroy
         SaveState("Default")
+        CubeDummy.Destroy()
         CubeDummy = Nothing
 
         For lngX = 0 To UBound(lngTex)
