@@ -27,6 +27,7 @@ Partial Public Class clsPiece
     Public Sub Destroy()
         MyMesh.Destroy()
         MyMesh = Nothing
+        DummyMesh.Destroy()
         Game = Nothing
         TV = Nothing
     End Sub
