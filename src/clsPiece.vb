@@ -128,16 +128,16 @@ Partial Public Class clsPiece
         vecRotation.z = vecRotation.z + (vecRotDir.z * 0.004 * TV.TimeElapsed * sngSpeed)
 
         'check rotations
-        If Math.Abs(vecRotation.x) > (3.14159265 / 2) Then
-            vecRotation.x = (3.14159265 / 2) * vecRotDir.x
+        If Math.Abs(vecRotation.x) > TV3DApplication.Constants.PiH Then
+            vecRotation.x = TV3DApplication.Constants.PiH * vecRotDir.x
             booRotating = False
         End If
-        If Math.Abs(vecRotation.y) > (3.14159265 / 2) Then
-            vecRotation.y = (3.14159265 / 2) * vecRotDir.y
+        If Math.Abs(vecRotation.y) > TV3DApplication.Constants.PiH Then
+            vecRotation.y = TV3DApplication.Constants.PiH * vecRotDir.y
             booRotating = False
         End If
-        If Math.Abs(vecRotation.z) > (3.14159265 / 2) Then
-            vecRotation.z = (3.14159265 / 2) * vecRotDir.z
+        If Math.Abs(vecRotation.z) > TV3DApplication.Constants.PiH Then
+            vecRotation.z = TV3DApplication.Constants.PiH * vecRotDir.z
             booRotating = False
         End If
 
