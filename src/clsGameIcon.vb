@@ -76,8 +76,8 @@ Public Class clsGameIcon
         If X = -1 Then  'left side
             ' Quarter and half turns in radians (pi/2, pi) that lay the plane on this face; the
             ' top face needs none.
-            NewX = -1.5707964
-            NewY = 1.5707964
+            NewX = -TV3DApplication.Constants.PiH
+            NewY = TV3DApplication.Constants.PiH
             ' SetIcon sets booClockwise from where on the piece the pick landed; the Select below
             ' then picks the side and inverts that direction for some sides, so it must run after
             ' SetIcon. The outer range only bounds the listed indexes; an unlisted index keeps the
@@ -105,8 +105,8 @@ Public Class clsGameIcon
             End Select
         End If
         If X = 1 Then   'right side
-            NewX = -1.5707964
-            NewY = -1.5707964
+            NewX = -TV3DApplication.Constants.PiH
+            NewY = -TV3DApplication.Constants.PiH
             SetIcon(vecPos.z, vecPos.y, 16, 11, 5, 22, 13)
             lngIndex = Game.Objects.Cube.GetCurrentIndex(Index)
             Select Case lngIndex
@@ -127,7 +127,7 @@ Public Class clsGameIcon
             End Select
         End If
         If Y = -1 Then  'bottom side
-            NewX = 3.1415927
+            NewX = TV3DApplication.Constants.Pi
             SetIcon(vecPos.x, -vecPos.z, 1, 18, 9, 11, 10)
             lngIndex = Game.Objects.Cube.GetCurrentIndex(Index)
             Select Case lngIndex
@@ -169,7 +169,7 @@ Public Class clsGameIcon
             End Select
         End If
         If Z = -1 Then  'front
-            NewX = -1.5707964
+            NewX = -TV3DApplication.Constants.PiH
             SetIcon(vecPos.x, vecPos.y, 7, 1, 3, 5, 4)
             lngIndex = Game.Objects.Cube.GetCurrentIndex(Index)
             Select Case lngIndex
@@ -189,8 +189,8 @@ Public Class clsGameIcon
             End Select
         End If
         If Z = 1 Then   'back
-            NewX = -1.5707964
-            NewY = 3.1415927
+            NewX = -TV3DApplication.Constants.PiH
+            NewY = TV3DApplication.Constants.Pi
             SetIcon(-vecPos.x, vecPos.y, 24, 18, 22, 20, 21)
             lngIndex = Game.Objects.Cube.GetCurrentIndex(Index)
             Select Case lngIndex
@@ -315,7 +315,7 @@ Public Class clsGameIcon
         With Invisible
             .SetMatrix(TV.Camera.GetMatrix)
             .MoveRelative(54, 0, 0)
-            .RotateX(-1.5707964)
+            .RotateX(-TV3DApplication.Constants.PiH)
             .SetScale(100, 1, 100)
         End With
     End Sub
